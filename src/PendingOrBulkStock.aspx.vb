@@ -180,7 +180,9 @@ Partial Public Class BloodBank_PendingOrBulkStock
                         ' gives "1234-B". It must match the FinalBagNo built in
                         ' btnRegistration_ServerClick.
                         finalBagNumber = CType(.FindControl("txtComponentBagNo"), TextBox).Text & "-" & barcodeBagNum
-                        If bloodBankBll.checkFinalbagnumberExist(finalBagNumber) = True Then
+                        ' A stored line that EditRow loaded has its bag number locked: its own bag is
+                        ' stored, so neither existence check applies to it.
+                        If CType(.FindControl("txtComponentBagNo"), TextBox).Enabled AndAlso bloodBankBll.checkFinalbagnumberExist(finalBagNumber) = True Then
                             RunScript("ShowError('Error','Bag Already Exist');", False)
                             CType(.FindControl("txtComponentBagNo"), TextBox).Focus()
                             Exit Sub
@@ -211,7 +213,7 @@ Partial Public Class BloodBank_PendingOrBulkStock
                             RunScript("ShowError('Warning',' Please enter Bag#');", False)
                             CType(.FindControl("txtComponentBagNo"), TextBox).Focus()
                             Exit Sub
-                        Else
+                        ElseIf CType(.FindControl("txtComponentBagNo"), TextBox).Enabled Then
                             Dim bag As New Object
                             ' A second existence check on the bare bag number. Only a result of
                             ' "Y" rejects the line; an empty or any other result lets it pass.
@@ -984,7 +986,7 @@ Partial Public Class BloodBank_PendingOrBulkStock
                     generalFunction.RunScript(Me, "$('#rptItemSelection_txtComponentRack').removeClass('Mandatory');", True)
                 End If
             Else
-                ViewState("Madatory") = Nothing
+                ViewState("Mandatory") = Nothing
                 generalFunction.RunScript(Me, "$('#rptItemSelection_txtComponentRack').removeClass('Mandatory');", True)
             End If
         Catch ex As Exception
