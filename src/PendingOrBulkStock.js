@@ -47,3 +47,4 @@ $(document).on('input change', 'input[list]', function () {
     var values = [option.data('code'), option.length ? value : '', option.data('info1'), option.data('info2')];
     $.each(pickers[$(this).attr('list')], function (i, name) { if (name) field(name).val(values[i] || ''); });
 });
+$(document).on('click', function () { $('#divMessage').addClass('disply'); });
