@@ -2,12 +2,13 @@
 // segment, so fields are found by the end of their id.
 function field(name) { return $('[id$=' + name + ']'); }
 
-// The tab headers switch between the entry form and the list; after the scripts of a request
-// have run, the tab follows whichever of the two is shown.
+// The tab headers switch between the entry form and the list; when a request's scripts show or
+// hide the entry form, the tabs follow.
 function loadTabs() {
     $('#LiOne').off('click').on('click', function () { showTab(true); });
     $('#LiTwo').off('click').on('click', function () { showTab(false); });
-    setTimeout(function () { showTab(!$('#PRLeftDiv').hasClass('disply')); }, 0);
+    var form = document.getElementById('PRLeftDiv');
+    if (form) new MutationObserver(function () { showTab(!$(form).hasClass('disply')); }).observe(form, { attributes: true, attributeFilter: ['class'] });
 }
 function showTab(entry) {
     $('#LiOne').toggleClass('active', entry); $('#LiTwo').toggleClass('active', !entry);
