@@ -17,8 +17,10 @@ function showTab(entry) {
     $('#btnRegClear').toggle(entry);
 }
 
-// A date picker on the footer's bleed date field, writing dd/MM/yyyy hh:mm:ss tt.
-function BleedDateCalender() {
+// A date picker on the footer's bleed date field, writing dd/MM/yyyy hh:mm:ss tt; it waits for the
+// page, since the code-behind calls it from a script block above the form's fields.
+function BleedDateCalender() { $(addBleedDatePicker); }
+function addBleedDatePicker() {
     var text = field('txtBleededDate');
     if (text.length == 0 || text.next('.bleedPicker').length) return;
     var picker = $('<input type="datetime-local" step="1" class="bleedPicker">').insertAfter(text);
