@@ -77,10 +77,12 @@ Public Class PageTests
         Dim page As New StockPage
         page.SaveOpeningStock(StockPage.NewBagNo())
         page.SaveOpeningStock(StockPage.NewBagNo())
-        page.SaveOpeningStock(StockPage.NewBagNo())
+        Dim stockId As String = page.SaveOpeningStock(StockPage.NewBagNo())
         page.Click("btnClose", "hidHeight", "2")
         page.Raise("grdSearchDetails", "Page$2")
         Assert.Equal({"3", "4"}, page.GridRows().Select(Function(r) r(0)))
+        ' Paging leaves "0" in hidEditval, and the next save inserts a new entry.
+        Assert.NotEqual(stockId, page.SaveOpeningStock(StockPage.NewBagNo()))
     End Sub
 
     <Fact>

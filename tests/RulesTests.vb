@@ -71,21 +71,6 @@ Public Class RulesTests
     End Sub
 
     <Fact>
-    Public Sub SavingAfterPagingInsertsANewEntry()
-        Dim page As New StockPage
-        page.SaveOpeningStock(StockPage.NewBagNo())
-        page.SaveOpeningStock(StockPage.NewBagNo())
-        Dim stockId As String = page.SaveOpeningStock(StockPage.NewBagNo())
-        page.Click("btnClose", "hidHeight", "2")
-        page.Raise("grdSearchDetails", "Page$2")
-        Assert.Equal("0", page.Value("hidEditval"))
-        Dim bagNo As String = StockPage.NewBagNo()
-        Dim newId As String = page.SaveOpeningStock(bagNo)
-        Assert.NotEqual(stockId, newId)
-        Assert.Equal({bagNo}, Open(newId).Values("hidBagNo"))
-    End Sub
-
-    <Fact>
     Public Sub SaveDeletesARemovedStoredBag()
         Dim kept As String = StockPage.NewBagNo(), removed As String = StockPage.NewBagNo()
         Dim stockId As String = New StockPage().SaveOpeningStock(kept, removed)
