@@ -1,7 +1,3 @@
-Imports System.Globalization
-Imports System.IO
-Imports System.Web.UI
-
 Namespace Cylaza.Mediware.CAS.Core
 
     Public Class GenFunction
