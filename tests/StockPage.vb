@@ -71,7 +71,6 @@ Public Class StockPage
         Next
         Dim target As String = Names(button).First()
         Dim tag As String = Regex.Match(Html, "<input[^>]*name=""" & Regex.Escape(target) & """[^>]*>").Value
-        form.RemoveAll(Function(f) f.Key = "__EVENTTARGET" OrElse f.Key = "__EVENTARGUMENT")
         Select Case Attribute(tag, "type")
             Case "image"
                 form.Add(New KeyValuePair(Of String, String)(target & ".x", "1"))
@@ -85,16 +84,12 @@ Public Class StockPage
     End Function
 
     ''' <summary>A postback raised by script, such as the grid's pager: __EVENTTARGET and __EVENTARGUMENT.</summary>
-    Public Function Raise(ByVal target As String, ByVal argument As String, ParamArray settings() As String) As StockPage
-        Dim form As List(Of KeyValuePair(Of String, String)) = Fields()
-        form.RemoveAll(Function(f) f.Key = "__EVENTTARGET" OrElse f.Key = "__EVENTARGUMENT" OrElse settings.Contains(f.Key))
-        For i As Integer = 0 To settings.Length - 1 Step 2
-            form.Add(New KeyValuePair(Of String, String)(settings(i), settings(i + 1)))
-        Next
-        Return PostBack(form, target, argument)
+    Public Function Raise(ByVal target As String, ByVal argument As String) As StockPage
+        Return PostBack(Fields(), target, argument)
     End Function
 
     Private Function PostBack(ByVal form As List(Of KeyValuePair(Of String, String)), ByVal target As String, ByVal argument As String) As StockPage
+        form.RemoveAll(Function(f) f.Key = "__EVENTTARGET" OrElse f.Key = "__EVENTARGUMENT")
         form.Add(New KeyValuePair(Of String, String)("__EVENTTARGET", target))
         form.Add(New KeyValuePair(Of String, String)("__EVENTARGUMENT", argument))
         Dim response As HttpResponseMessage = client.PostAsync(Url, New FormUrlEncodedContent(form)).Result
