@@ -33,7 +33,7 @@ Namespace Cylaza.Mediware.CAS.Core
                          "FROM bb_stock s LEFT JOIN bb_labtech t ON t.code = s.tech_code LEFT JOIN bb_supplier p ON p.code = s.supplier_code " &
                          "WHERE s.hocode = @p0 AND (@p1 = '' OR s.stock_id::text = @p1) AND (@p2::date IS NULL OR s.entry_date = @p2::date) " &
                          "AND (@p3 = '' OR t.name ILIKE '%' || @p3 || '%') AND (@p4 = '' OR p.name ILIKE '%' || @p4 || '%') ORDER BY s.stock_id",
-                         hoCode, Trim(stockID), If(entryDate = Nothing, Nothing, CType(entryDate, Object)), Trim(labTech), Trim(supplier))
+                         hoCode, Trim(stockID), DateOrNull(entryDate), Trim(labTech), Trim(supplier))
         End Function
 
         ''' <summary>An entry's bags in their order, dates as the text that the page parses again on save.</summary>
