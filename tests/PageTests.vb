@@ -6,12 +6,10 @@ Public Class PageTests
     <Fact>
     Public Sub OpenPageListsStoredEntriesAndSettings()
         Dim stockId As String = New StockPage().SaveOpeningStock(StockPage.NewBagNo())
-        Dim page As New StockPage
-        page.Click("btnSearch", "hidHeight", "100000")
         Dim rows As List(Of String()) = New StockPage().Click("btnClose", "hidHeight", "100000").GridRows()
         Assert.Equal(Enumerable.Range(1, rows.Count).Select(Function(n) n.ToString()), rows.Select(Function(r) r(0)))
         Assert.Contains(rows, Function(r) r(1) = stockId)
-        page = New StockPage
+        Dim page As New StockPage
         Assert.Equal(Today, page.Value("txtEntryDate"))
         Assert.Equal("M", page.Value("hidbaggentype"))
         Assert.Contains("txtComponentRack').addClass('Mandatory')", page.Html)
