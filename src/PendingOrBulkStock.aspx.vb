@@ -126,8 +126,6 @@ Partial Public Class BloodBank_PendingOrBulkStock
             Dim dtbFoot As New DataTable
             Dim dtr As DataRow = Nothing
             Dim rowCount As Integer = 0
-            Dim totRow As Integer = 0
-            Dim AddMode As Integer = 0
             Dim ReadOnlyMode As Boolean = False
 
             dtbFoot.Columns.Add("SLno")
@@ -252,8 +250,6 @@ Partial Public Class BloodBank_PendingOrBulkStock
                             Exit Sub
                         End If
 
-                        Dim ExpiryDate As String = CType(.FindControl("txtComponentExpiryDate"), HtmlInputText).Value
-
                         If CType(.FindControl("txtComponentExpiryDate"), HtmlInputText).Value = "" Then
                             RunScript("ShowError('Warning','Expiry date cannot be blank');", False)
                             CType(.FindControl("txtComponentExpiryDate"), HtmlInputText).Focus()
@@ -319,7 +315,6 @@ Partial Public Class BloodBank_PendingOrBulkStock
                             dtr("EditMode") = CType(.Items(i).FindControl("hidEdit"), HtmlInputHidden).Value
                             dtr("RemoveMode") = CType(.Items(i).FindControl("hidRemove"), HtmlInputHidden).Value
                             dtr("SaveMode") = CType(.Items(i).FindControl("hidSaved"), HtmlInputHidden).Value
-                            totRow = dtr("SLno")
                             dtbFoot.Rows.Add(dtr)
                         Next
                     End With
@@ -377,7 +372,6 @@ Partial Public Class BloodBank_PendingOrBulkStock
                         dtr("RackName") = CType(.FindControl("txtComponentRack"), TextBox).Text
                         dtr("Remarks") = CType(.FindControl("txtComponentRemarks"), TextBox).Text
                         dtr("BleededDate") = CType(.FindControl("txtBleededDate"), HtmlInputText).Value
-                        totRow = dtr("SLno")
                     End With
 
                     ' This adds only a new row. An edited row is already in dtbFoot and now
