@@ -32,7 +32,6 @@ Partial Public Class BloodBank_PendingOrBulkStock
             Dim bloodBankBll As New BloodBankBLL
             Dim dtbBulk As New DataTable
             Dim genFn As New GenFunction
-            Dim totRow As Integer
 
             ' ItemCommand and btnRegistration_ServerClick call ToString on this session value, so
             ' it has to be set before any command arrives.
@@ -53,8 +52,7 @@ Partial Public Class BloodBank_PendingOrBulkStock
                 ' the stock ID.
                 dtbBulk.Columns.Add("SLNO").SetOrdinal(0)
                 For i As Integer = 0 To dtbBulk.Rows.Count - 1
-                    totRow = i
-                    dtbBulk.Rows(i)("SLNO") = totRow + 1
+                    dtbBulk.Rows(i)("SLNO") = i + 1
                 Next
                 ' The page size is taken from hidHeight only when it is above 1. Otherwise the
                 ' grid keeps its configured size.
@@ -354,13 +352,7 @@ Partial Public Class BloodBank_PendingOrBulkStock
                         dtr("BloodVolume") = Val(CType(.FindControl("txtComponentBloodVolume"), TextBox).Text)
                         ' The checkbox is stored as the text "Yes" or "No". EditRow and the save
                         ' compare it in upper case against "YES" and "NO".
-                        Dim ScreenStatus As Boolean = False
-
-                        If CType(.FindControl("chkScreenStatus"), CheckBox).Checked = True Then
-                            ScreenStatus = True
-                        End If
-
-                        If ScreenStatus Then
+                        If CType(.FindControl("chkScreenStatus"), CheckBox).Checked Then
                             dtr("ScreenStatus") = "Yes"
                         Else
                             dtr("ScreenStatus") = "No"
@@ -760,12 +752,10 @@ Partial Public Class BloodBank_PendingOrBulkStock
 
             Dim bloodBankBll As New BloodBankBLL
             Dim dtbBulk As New DataTable
-            Dim totRow As Integer
             dtbBulk = bloodBankBll.RetrieveBulkStocks("", Nothing, "", "", Trim(Session("HoCode")))
             dtbBulk.Columns.Add("SLNO").SetOrdinal(0)
             For i As Integer = 0 To dtbBulk.Rows.Count - 1
-                totRow = i
-                dtbBulk.Rows(i)("SLNO") = totRow + 1
+                dtbBulk.Rows(i)("SLNO") = i + 1
             Next
             If Val(hidHeight.Value) > 1 Then
                 grdSearchDetails.PageSize = Val(hidHeight.Value)
@@ -813,7 +803,6 @@ Partial Public Class BloodBank_PendingOrBulkStock
             Dim dtbComponents As New DataTable
 
             Dim genFunction As New GenFunction
-            Dim totRow As Integer
 
             hidEditval.Value = StockID
             dtbBulk = bloodBankBll.RetrieveBulkStocks(StockID, Nothing, "", "", Trim(Session("HoCode")))
@@ -847,8 +836,7 @@ Partial Public Class BloodBank_PendingOrBulkStock
                     dtbComponents.Columns.Add("RemoveMode")
                     dtbComponents.Columns.Add("SaveMode")
                     For i As Integer = 0 To dtbComponents.Rows.Count - 1
-                        totRow = i
-                        dtbComponents.Rows(i)("SLno") = totRow + 1
+                        dtbComponents.Rows(i)("SLno") = i + 1
                     Next
                     rptItemSelection.DataSource = dtbComponents
                     rptItemSelection.DataBind()
