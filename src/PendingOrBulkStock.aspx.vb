@@ -180,19 +180,19 @@ Partial Public Class BloodBank_PendingOrBulkStock
                         ' stored, so neither existence check applies to it.
                         If CType(.FindControl("txtComponentBagNo"), TextBox).Enabled AndAlso bloodBankBll.checkFinalbagnumberExist(finalBagNumber) = True Then
                             RunScript("ShowError('Error','Bag Already Exist');", False)
-                            CType(.FindControl("txtComponentBagNo"), TextBox).Focus()
+                            .FindControl("txtComponentBagNo").Focus()
                             Exit Sub
                         End If
                         ' The checks run top to bottom and stop at the first failure, focusing
                         ' that field.
                         If CType(.FindControl("txtBloodGroupName"), TextBox).Text = "" Then
                             RunScript("ShowError('Warning','Please select any blood group');", False)
-                            CType(.FindControl("txtBloodGroupName"), TextBox).Focus()
+                            .FindControl("txtBloodGroupName").Focus()
                             Exit Sub
                         End If
                         If CType(.FindControl("txtComponentName"), TextBox).Text = "" Then
                             RunScript("ShowError('Warning','Please select component');", False)
-                            CType(.FindControl("txtComponentName"), TextBox).Focus()
+                            .FindControl("txtComponentName").Focus()
                             Exit Sub
                         Else
                             ' A type is required only for the RBC component. The save sends
@@ -200,14 +200,14 @@ Partial Public Class BloodBank_PendingOrBulkStock
                             If CType(.FindControl("txtComponentName"), TextBox).Text.Trim = "RBC" Then
                                 If CType(.FindControl("txtTypeName"), TextBox).Text = "" Then
                                     RunScript("ShowError('Warning','Please select type');", False)
-                                    CType(.FindControl("txtTypeName"), TextBox).Focus()
+                                    .FindControl("txtTypeName").Focus()
                                     Exit Sub
                                 End If
                             End If
                         End If
                         If CType(.FindControl("txtComponentBagNo"), TextBox).Text = "" Then
                             RunScript("ShowError('Warning',' Please enter Bag#');", False)
-                            CType(.FindControl("txtComponentBagNo"), TextBox).Focus()
+                            .FindControl("txtComponentBagNo").Focus()
                             Exit Sub
                         ElseIf CType(.FindControl("txtComponentBagNo"), TextBox).Enabled Then
                             Dim bag As New Object
@@ -217,25 +217,25 @@ Partial Public Class BloodBank_PendingOrBulkStock
                             If Len(bag.ToString.Trim) > 0 Then
                                 If bag.ToString.Trim = "Y" Then
                                     RunScript("ShowError('Warning','Entered Bag Number Already Exists');", False)
-                                    CType(.FindControl("txtComponentBagNo"), TextBox).Focus()
+                                    .FindControl("txtComponentBagNo").Focus()
                                     Exit Sub
                                 End If
                             End If
                         End If
                         If CType(.FindControl("txtSegmentNo"), TextBox).Text = "" Then
                             RunScript("ShowError('Warning',' Please enter Segment#');", False)
-                            CType(.FindControl("txtSegmentNo"), TextBox).Focus()
+                            .FindControl("txtSegmentNo").Focus()
                             Exit Sub
                         End If
 
                         If CType(.FindControl("txtLotNo"), TextBox).Text = "" Then
                             RunScript("ShowError('Warning',' Please enter Lot#');", False)
-                            CType(.FindControl("txtLotNo"), TextBox).Focus()
+                            .FindControl("txtLotNo").Focus()
                             Exit Sub
                         End If
                         If CType(.FindControl("txtComponentBloodVolume"), TextBox).Text = "" Then
                             RunScript("ShowError('Warning','Please enter blood volume');", False)
-                            CType(.FindControl("txtComponentBloodVolume"), TextBox).Focus()
+                            .FindControl("txtComponentBloodVolume").Focus()
                             Exit Sub
                         End If
 
@@ -243,14 +243,14 @@ Partial Public Class BloodBank_PendingOrBulkStock
                         ' Val at the copy step below turns text that is not a number into 0.
                         If CType(.FindControl("txtComponentBloodVolume"), TextBox).Text = "0" Then
                             RunScript("ShowError('Warning',' Blood volume cannot be zero');", False)
-                            CType(.FindControl("txtComponentBloodVolume"), TextBox).Focus()
+                            .FindControl("txtComponentBloodVolume").Focus()
                             CType(.FindControl("txtComponentBloodVolume"), TextBox).Text = ""
                             Exit Sub
                         End If
 
                         If CType(.FindControl("txtComponentExpiryDate"), HtmlInputText).Value = "" Then
                             RunScript("ShowError('Warning','Expiry date cannot be blank');", False)
-                            CType(.FindControl("txtComponentExpiryDate"), HtmlInputText).Focus()
+                            .FindControl("txtComponentExpiryDate").Focus()
                             Exit Sub
                         Else
                             If CType(.FindControl("txtComponentExpiryDate"), HtmlInputText).Value <> "" Then
@@ -261,7 +261,7 @@ Partial Public Class BloodBank_PendingOrBulkStock
                                 Dim DateDiff As Long = DateAndTime.DateDiff(DateInterval.Day, DateAndTime.Today, ExpDate)
                                 If DateDiff <= 0 Then
                                     RunScript("ShowError('Warning','Expiry date cannot be less than today');", False)
-                                    CType(.FindControl("txtComponentExpiryDate"), HtmlInputText).Focus()
+                                    .FindControl("txtComponentExpiryDate").Focus()
                                     Exit Sub
                                 End If
                             End If
@@ -273,7 +273,7 @@ Partial Public Class BloodBank_PendingOrBulkStock
                                 Dim dtb As DataTable = CType(ViewState("Mandatory"), DataTable)
                                 If dtb.Select("[MDC_SCREEN]='ENTERBLEEDINGDETAILS' AND [MDC_FIELD]='BB_Rack'").Count > 0 Then
                                     RunScript("ShowError('Warning','Please enter Rack#');", False)
-                                    CType(.FindControl("txtComponentRack"), TextBox).Focus()
+                                    .FindControl("txtComponentRack").Focus()
                                     Exit Sub
                                 End If
                             End If
@@ -336,7 +336,7 @@ Partial Public Class BloodBank_PendingOrBulkStock
                         Else
                             ' In the new-line path, a bag number already in the list is rejected.
                             RunScript("ShowError('Warning','Bag already added');", False)
-                            CType(.FindControl("txtBloodGroupName"), TextBox).Focus()
+                            .FindControl("txtBloodGroupName").Focus()
                             Exit Sub
                         End If
 
@@ -840,14 +840,14 @@ Partial Public Class BloodBank_PendingOrBulkStock
                     Next
                     rptItemSelection.DataSource = dtbComponents
                     rptItemSelection.DataBind()
-                    CType(rptItemSelection.Controls(rptItemSelection.Controls.Count - 1).Controls(0).FindControl("txtBloodGroupName"), TextBox).Focus()
+                    rptItemSelection.Controls(rptItemSelection.Controls.Count - 1).Controls(0).FindControl("txtBloodGroupName").Focus()
                 Else
                     ' With no stored bags, the empty-table bind from FillRepeater keeps the footer
                     ' rendered, so the focus call below finds the blood group field.
                     rptItemSelection.DataSource = Nothing
                     rptItemSelection.DataBind()
                     FillRepeater()
-                    CType(rptItemSelection.Controls(rptItemSelection.Controls.Count - 1).Controls(0).FindControl("txtBloodGroupName"), TextBox).Focus()
+                    rptItemSelection.Controls(rptItemSelection.Controls.Count - 1).Controls(0).FindControl("txtBloodGroupName").Focus()
                 End If
             Else
                 RunScript("ShowError('Warning','Unable to retrieve selected data');", False)
